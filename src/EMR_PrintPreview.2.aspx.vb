@@ -213,7 +213,6 @@ Partial Public Class EMR_PrintPreview
 
 
             If _ImmunizationTable.Rows.Count > 0 Then
-                _StringBuilder.Clear()
 
                 _StringBuilder.AppendLine("<h2 class='PrintSubTitle'>Vaccination</h2>")
                 _StringBuilder.AppendLine("<table style='width: 100%;' class='CommonTable'>")

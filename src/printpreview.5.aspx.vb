@@ -160,7 +160,7 @@ Partial Public Class EMR_PrintPreview
                                 Else
 
                                     If Not IsDBNull(dtPatMedDiagnosis.Rows(k)("tsc_result")) Then
-
+                                        objStrBuilder.AppendLine("<td>" & Server.HtmlEncode(Convert.ToString(dtPatMedDiagnosis.Rows(k)("tsc_result"))) & "</td>")
                                     Else
                                         objStrBuilder.AppendLine("<td></td>")
                                     End If
