@@ -18,10 +18,10 @@ if [ ! -d "$run/pgdata" ]; then
     fresh=1
 fi
 as_postgres "$pgbin/pg_ctl" -D "$run/pgdata" -l "$run/pgdata/server.log" -w \
-    -o "-h 127.0.0.1 -p 5432 -k /tmp" start >/dev/null
+    -o "-h 127.0.0.1 -p 55432 -k /tmp" start >/dev/null
 if [ "${fresh:-0}" = 1 ]; then
-    psql -h 127.0.0.1 -U postgres -q -c "CREATE ROLE emr LOGIN PASSWORD 'emr'" -c "CREATE DATABASE dialysis OWNER emr"
-    psql -h 127.0.0.1 -U emr -d dialysis -q -v ON_ERROR_STOP=1 -f "$root/db/schema.sql"
+    psql -h 127.0.0.1 -p 55432 -U postgres -q -c "CREATE ROLE emr LOGIN PASSWORD 'emr'" -c "CREATE DATABASE dialysis OWNER emr"
+    psql -h 127.0.0.1 -p 55432 -U emr -d dialysis -q -v ON_ERROR_STOP=1 -f "$root/db/schema.sql"
 fi
 
 MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:9000 \

@@ -54,7 +54,7 @@ End Class
 
 ''' <summary>Test data goes straight into the site's database.</summary>
 Public Module Db
-    Public Const Connection As String = "Host=127.0.0.1;Port=5432;Database=dialysis;Username=emr;Password=emr"
+    Public Const Connection As String = "Host=127.0.0.1;Port=55432;Database=dialysis;Username=emr;Password=emr"
 
     ''' <summary>Runs the SQL with named values given as name, value pairs; returns the first value it selects.</summary>
     Public Function Exec(ByVal sql As String, ByVal ParamArray pairs As Object()) As Object
