@@ -44,6 +44,7 @@ http {
     server {
         listen 127.0.0.1:8080;
         root $root/src;
+        charset utf-8;
         location ~ ^/(bin|obj)/ { deny all; }
         location ~ (\.aspx|\.axd)\$ {
             include /etc/nginx/fastcgi_params;
@@ -58,7 +59,7 @@ mkdir -p "$run/nginx-tmp"
 nginx -c "$run/nginx.conf"
 
 for _ in $(seq 1 60); do
-    curl -s -o /dev/null "http://127.0.0.1:8080/SignIn.aspx" && exit 0
+    curl -sf -o /dev/null "http://127.0.0.1:8080/SignIn.aspx" && exit 0
     sleep 1
 done
 echo "the site did not answer; see $run/fastcgi.log" >&2

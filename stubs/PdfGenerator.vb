@@ -19,7 +19,7 @@ Namespace Cylaza.Sysatro.PdfGenerator
         Public Function GeneratePdfDocument(ByVal sendToResponse As Boolean) As String
             ErrorString = ""
             Try
-                Dim start As New ProcessStartInfo("wkhtmltopdf", "-q - -") With {
+                Dim start As New ProcessStartInfo("wkhtmltopdf", "-q --encoding utf-8 - -") With {
                     .UseShellExecute = False, .RedirectStandardInput = True,
                     .RedirectStandardOutput = True, .RedirectStandardError = True}
                 Dim pdf As New MemoryStream
