@@ -50,7 +50,7 @@ Public Class RecordTests
     Public Sub PatientRecords_SortPostBackWithANarrowerRangeListsOnlyThatRange()
         AddSessions()
         Dim query As String = "Page=DL_PRECORD&Pt_No=" & pt & "&VisitNo=" & visitNo
-        Dim delta As String = web.SortPostBack(web.GetPage(query), query, Day(30), Day(0))
+        Dim delta As String = web.SortPostBack(web.GetPage(query), query, Day(30), Day(10))
         Assert.Contains("|updatePanel|UpdatePanel1|", delta)
         Assert.Equal({Day(10)}, Rows(delta, "Dialysis Patient Record").Select(Function(r) r(0)).ToArray())
         Assert.Contains(">" & Day(30) & "</label>", delta)
