@@ -42,7 +42,7 @@ Public Class Site
         Return Client.SendAsync(request).Result.Content.ReadAsStringAsync().Result
     End Function
 
-    ''' <summary>The text of the page's print area, with white space collapsed.</summary>
+    ''' <summary>The HTML with each run of white space made one blank.</summary>
     Public Shared Function Flat(ByVal html As String) As String
         Return Regex.Replace(html, "\s+", " ")
     End Function
