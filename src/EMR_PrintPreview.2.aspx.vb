@@ -129,7 +129,8 @@ Partial Public Class EMR_PrintPreview
                 Dim _UserName As Object
                 dtUser = _UserProfileBll.GetDatatable("")
 
-                _UserName = dtUser.Select("[UserCode]='" & Session("UserCode") & "'")(0)("UserName")
+                Dim drUser As DataRow() = dtUser.Select("[UserCode]='" & Session("UserCode") & "'")
+                If drUser.Length > 0 Then _UserName = drUser(0)("UserName")
 
                 _FileData = _FileData.Replace("[EnterBy]", HtmlText(_UserName))
                 _StringBuilder.Clear()
@@ -229,7 +230,7 @@ Partial Public Class EMR_PrintPreview
                 _StringBuilder.AppendLine("Remarks</td>")
                 _StringBuilder.AppendLine("</tr>")
                 For Each rowTR As DataRow In _ImmunizationTable.Rows()
-                    _StringBuilder.AppendLine("</tr>")
+                    _StringBuilder.AppendLine("<tr>")
                     _StringBuilder.AppendLine("<td>")
                     _StringBuilder.AppendLine("" & HtmlText(rowTR("VACCINATION")) & "</td>")
                     _StringBuilder.AppendLine("<td>")

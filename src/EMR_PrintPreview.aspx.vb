@@ -91,7 +91,7 @@ Partial Public Class EMR_PrintPreview
                 strHTML.AppendLine("<td>")
                 strHTML.AppendLine("FBV</td>")
                 strHTML.AppendLine("<td>")
-                If Not IsDBNull(dtVisitDialInfo.Rows(0)("Dvc_Lddialyzerbrand")) Then
+                If Not IsDBNull(dtVisitDialInfo.Rows(0)("DVN_LDFBV")) Then
                     strHTML.AppendLine("" & IIf(Not IsDBNull(dtVisitDialInfo.Rows(0)("DVN_LDFBV")), dtVisitDialInfo.Rows(0)("DVN_LDFBV"), "--") & "")
                 ElseIf dtPreviousDialDetails.Rows.Count > 0 Then
                     strHTML.AppendLine("" & IIf(Not IsDBNull(dtPreviousDialDetails.Rows(0)("Dun_Fbv")), dtPreviousDialDetails.Rows(0)("Dun_Fbv"), "--") & "")

@@ -155,9 +155,9 @@ Partial Class EMR_PrintPreview
                     strBf.AppendLine("</tr>")
                     strBf.AppendLine("<tr>")
                     strBf.AppendLine("<td>")
-                    ' A status code other than these five prints nothing and leaves the cell
-                    ' blank.
-                    Select Case .Rows(0)("HPC_FINALSTATUS")
+                    ' A status code other than these five, or none yet, prints nothing and
+                    ' leaves the cell blank.
+                    Select Case .Rows(0)("HPC_FINALSTATUS").ToString
                         Case "NON"
                             strBf.AppendLine("None")
                         Case "CGH"

@@ -67,7 +67,7 @@ Partial Public Class EMR_PrintPreview
                     strBuild.AppendLine("<td>")
                     strBuild.AppendLine("BP</td>")
                     strBuild.AppendLine("<td>")
-                    If IsDBNull(.Rows(0)("DPN_OBSBP")) = False AndAlso .Rows(0)("DPN_OBDBP") Then
+                    If IsDBNull(.Rows(0)("DPN_OBSBP")) = False AndAlso IsDBNull(.Rows(0)("DPN_OBDBP")) = False Then
                         _strComments = _strComments & .Rows(0)("DPN_OBSBP") & " / " & .Rows(0)("DPN_OBDBP") & " mmHg"
                     End If
                     ' _strComments starts empty, so when the reading is not shown this cell is

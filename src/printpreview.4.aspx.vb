@@ -121,6 +121,8 @@ Partial Public Class EMR_PrintPreview
                             ' The same dd/MM/yyyy invariant format as the range labels keeps row
                             ' dates consistent with the header.
                             strContent.AppendLine("<td style='white-space:wrap'>" & CDate(dvm("DVD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "</td>")
+                        Else
+                            strContent.AppendLine("<td>-</td>")
                         End If
                         ' SN is the 1-based position in the result set, not a stored value: the
                         ' third row prints 3.
@@ -156,10 +158,10 @@ Partial Public Class EMR_PrintPreview
                             ' This makes one lookup per row that has an access type. Only the
                             ' first returned row's ASC_DESC is shown.
                             tmpdtb = dialysis.GelAllAccessTypes(dvm("DPC_ACC_TYPE"))
-                            If Not tmpdtb Is Nothing Then
-                                If tmpdtb.Rows.Count > 0 Then
-                                    strContent.AppendLine("<td style='white-space:wrap'>" & HttpUtility.HtmlEncode(tmpdtb.Rows(0)("ASC_DESC")) & "</td>")
-                                End If
+                            If Not tmpdtb Is Nothing AndAlso tmpdtb.Rows.Count > 0 Then
+                                strContent.AppendLine("<td style='white-space:wrap'>" & HttpUtility.HtmlEncode(tmpdtb.Rows(0)("ASC_DESC")) & "</td>")
+                            Else
+                                strContent.AppendLine("<td></td>")
                             End If
                         Else
                             strContent.AppendLine("<td></td>")
@@ -175,7 +177,7 @@ Partial Public Class EMR_PrintPreview
                         Else
                             strContent.AppendLine("<td></td>")
                         End If
-                        If Not IsDBNull(dvm("DPN_OBSBP")) Then
+                        If Not IsDBNull(dvm("DPN_OBSBP")) AndAlso Not IsDBNull(dvm("DPN_OBDBP")) Then
                             ' Pre-dialysis pressure prints as systolic-diastolic, so 140 and 90
                             ' give "140-90".
                             strContent.AppendLine("<td style='white-space:wrap'>" & HttpUtility.HtmlEncode(dvm("DPN_OBSBP")) & "-" & HttpUtility.HtmlEncode(dvm("DPN_OBDBP")) & "</td>")

@@ -133,9 +133,9 @@ Partial Public Class EMR_PrintPreview
                                     If Not IsDBNull(dtPatMedDiagnosis.Rows(k)("TSN_FROM_NORM")) Then
                                         If Not IsDBNull(dtPatMedDiagnosis.Rows(k)("TSC_UNITS")) Then
                                             ' A result is shown in red when it is below
-                                            ' TSN_FROM_NORM or above TSN_TO_NORM. A value equal to
-                                            ' either limit counts as in range.
-                                            If dtPatMedDiagnosis.Rows(k)("TSN_FROM_NORM") > dtPatMedDiagnosis.Rows(k)("tsn_result") Or dtPatMedDiagnosis.Rows(k)("TSN_TO_NORM") < dtPatMedDiagnosis.Rows(k)("tsn_result") Then
+                                            ' TSN_FROM_NORM or above a TSN_TO_NORM that is set. A
+                                            ' value equal to either limit counts as in range.
+                                            If dtPatMedDiagnosis.Rows(k)("TSN_FROM_NORM") > dtPatMedDiagnosis.Rows(k)("tsn_result") OrElse (Not IsDBNull(dtPatMedDiagnosis.Rows(k)("TSN_TO_NORM")) AndAlso dtPatMedDiagnosis.Rows(k)("TSN_TO_NORM") < dtPatMedDiagnosis.Rows(k)("tsn_result")) Then
                                                 ' "###0.##" gives at most two decimals and drops
                                                 ' trailing zeros: 7.456 prints as "7.46" and 7
                                                 ' prints as "7". The units follow the number with no

@@ -46,7 +46,7 @@ Partial Public Class EMR_PrintPreview
 
             ElseIf PageName = "DL_PRECORD" Then
                 hidTdte.Value = DateTime.Today.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
-                hidFdte.Value = CStr(DateTime.Today.AddYears(-1))
+                hidFdte.Value = DateTime.Today.AddYears(-1).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
                 divPeriod.Visible = True
                 hidReportType.Value = "DL_PRECORD"
@@ -55,7 +55,7 @@ Partial Public Class EMR_PrintPreview
                 imgbtnclose.Visible = False
             ElseIf PageName = "DL_HDINVTREATMENTS" Then
                 hidTdte.Value = DateTime.Today.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
-                hidFdte.Value = CStr(DateTime.Today.AddYears(-1))
+                hidFdte.Value = DateTime.Today.AddYears(-1).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
                 divPeriod.Visible = True
                 hidReportType.Value = "DL_HDINVTREATMENTS"

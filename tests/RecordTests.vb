@@ -78,13 +78,15 @@ Public Class RecordTests
         AddResult(40, "Hb repeat", 13D, Nothing, "g/dL")
         AddResult(5, "Haemoglobin", 16.5D, Nothing, "g/dL")
         AddResult(500, "Haemoglobin", 11D, Nothing, "g/dL")
+        Exec("INSERT INTO lab_result VALUES (@pt, @d, 'Urea', 20, NULL, 12, NULL, 'mg/dL')", "pt", pt, "d", Date.Today.AddDays(-5).AddHours(9))
         Dim html As String = web.GetPage("Page=DL_HDINVTREATMENTS&Pt_No=" & pt & "&VisitNo=" & visitNo)
         Dim table = Rows(html, "Investigation and Treatment Summary")
         Assert.Contains("<tr> <td>Date</td> <td>" & Day(40) & "</td> <td>" & Day(5) & "</td> </tr>", Site.Flat(html))
         Assert.Equal({"Haemoglobin", "<span style='color:red'>9.46g/dL</span>", ""}, table(0))
         Assert.Equal({"Hb repeat", "13g/dL", ""}, table(1))
         Assert.Equal({"Haemoglobin", "", "<span style='color:red'>16.5g/dL</span>"}, table(2))
-        Assert.Equal(3, table.Count)
+        Assert.Equal({"Urea", "", "20mg/dL"}, table(3))
+        Assert.Equal(4, table.Count)
     End Sub
 
     <Fact>

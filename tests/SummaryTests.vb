@@ -148,6 +148,7 @@ Public Class SummaryTests
         AddVisit(pt, visitNo, New Date(2026, 11, 3), ", dvn_ldprewgt, dvn_preldsbp, dvn_prelddbp", ", 0, 140, NULL")
         Exec("INSERT INTO hd_post_assessment (dv_slno, hpn_ldprewgt, hpn_temprature, hpn_pulse, hpn_ldsbp, hpn_lddbp, hpc_finalstatus) " &
              "SELECT dv_slno, 0, NULL, -5, 120, NULL, 'NON' FROM dialysis_visit WHERE visitno = @v; " &
+             "INSERT INTO dialysis_plan (dv_slno, dpn_obsbp, dpn_obdbp) SELECT dv_slno, 150, NULL FROM dialysis_visit WHERE visitno = @v; " &
              "INSERT INTO hd_flowsheet (dv_slno, taketime, sbp, dbp, pulse) SELECT dv_slno, '2026-11-03 09:00', 0, -1, NULL FROM dialysis_visit WHERE visitno = @v",
              "v", visitNo)
         Dim area As String = PrintArea(web.GetPage("Page=DL_SUMMARY&Pt_No=" & pt & "&VisitNo=" & visitNo & "&DoCode=" & doc))
@@ -157,6 +158,9 @@ Public Class SummaryTests
         Assert.Contains("Temperature</td> <td> -- <sup>o</sup>F", area)
         Assert.Contains("Pulse</td> <td> -- /min", area)
         Assert.Contains("120 SBP -- DBP", area)
+        Assert.Contains("<h2 class='PrintSubTitle'>Objective</h2>", area)
+        Assert.Contains("<td> BP</td> <td> </td>", area)
+        Assert.Contains("<h2 class='PrintSubTitle'>Anticoagulation</h2>", area)
         Assert.Contains("<td> 03/11/2026 09:00 AM </td> <td> -- / -- </td> <td> -- </td>", area)
     End Sub
 
@@ -168,6 +172,8 @@ Public Class SummaryTests
         Exec("INSERT INTO dialyser_usage (dv_slno, dun_fbv, dun_bloodtubings, dud_date) SELECT dv_slno, 81, 2, '2026-10-28 08:00' FROM dialysis_visit WHERE visitno = @v",
              "v", previous)
         AddVisit(pt, visitNo, New Date(2026, 10, 30))
+        Dim ownFbv As String = Site.NewKey("V")
+        AddVisit(pt, ownFbv, New Date(2026, 10, 31), ", dvn_ldfbv", ", 77")
         Dim area As String = PrintArea(web.GetPage("Page=DL_SUMMARY&Pt_No=" & pt & "&VisitNo=" & visitNo & "&DoCode=" & doc))
         Assert.Contains("Machine</td> <td> HD-PREV </td>", area)
         Assert.Contains("Blood tubings</td> <td> 2 </td>", area)
@@ -177,23 +183,27 @@ Public Class SummaryTests
         Assert.Contains("Reuse No</td> <td> 3 </td>", area)
         Assert.Contains("Last Dialysis Date</td> <td> 28/10/2026 </td>", area)
 
+        Dim fbvWithoutBrand As String = PrintArea(web.GetPage("Page=DL_SUMMARY&Pt_No=" & pt & "&VisitNo=" & ownFbv & "&DoCode=" & doc))
+        Assert.Contains("FBV</td> <td> 77 </td>", fbvWithoutBrand)
+
         Dim own As String = PrintArea(web.GetPage(visit.Query))
         Assert.Contains("Machine</td> <td> HD-05 </td>", own)
         Assert.Contains("Last Dialysis Date</td> <td> 17/11/2026 </td>", own)
     End Sub
 
     <Fact>
-    Public Sub FinalStatus_ShowsTheCodesTextAndNothingForAnUnknownCode()
+    Public Sub FinalStatus_ShowsTheCodesTextAndNothingForAnUnknownOrMissingCode()
         Dim pt As String = Site.NewKey("P"), doc As String = Site.NewKey("D")
         AddPatient(pt, doc)
         Dim shown As New List(Of String)
-        For Each code As String In {"REO", "XYZ"}
+        For Each code As String In {"REO", "XYZ", Nothing}
             Dim visitNo As String = Site.NewKey("V")
             AddVisit(pt, visitNo, New Date(2026, 11, 4))
             Exec("INSERT INTO hd_post_assessment (dv_slno, hpc_finalstatus) SELECT dv_slno, @c FROM dialysis_visit WHERE visitno = @v", "v", visitNo, "c", code)
             Dim area As String = PrintArea(web.GetPage("Page=DL_SUMMARY&Pt_No=" & pt & "&VisitNo=" & visitNo & "&DoCode=" & doc))
+            Assert.DoesNotContain("[PostAssessment]", area)
             shown.Add(Regex.Match(area, "Final Status</h2> </td> </tr> <tr> <td>(.*?)</td>").Groups(1).Value.Trim())
         Next
-        Assert.Equal({"Refer to emergency for observetion", ""}, shown.ToArray())
+        Assert.Equal({"Refer to emergency for observetion", "", ""}, shown.ToArray())
     End Sub
 End Class
