@@ -204,7 +204,7 @@ Partial Public Class EMR_PrintPreview
                 str = str.Replace("[Vaccination]", "")
 
 
-                HdSummeryDialyserUsage(str)
+                HdSummaryDialyserUsage(str)
                 objStrBuilder.Clear()
 
                 PrintAreaDiv.InnerHtml = str
@@ -219,7 +219,7 @@ Partial Public Class EMR_PrintPreview
     End Sub
 
 
-    Private Sub HdSummeryMedication(ByRef _FileData As String)
+    Private Sub HdSummaryMedication(ByRef _FileData As String)
         Dim _dilysBLL As DialysisBLL = New DialysisBLL()
         Dim dtMeds As DataTable = New DataTable()
         Dim objStrBuilder As StringBuilder = New StringBuilder()

@@ -84,7 +84,7 @@ Partial Public Class EMR_PrintPreview
             End If
 
             Dim dialysisranges As DataTable
-            dialysisranges = dialysis.GetdialysisRecords(Request("Pt_No"), sgDte, egDte)
+            dialysisranges = dialysis.GetDialysisRecords(Request("Pt_No"), sgDte, egDte)
             If Not dialysisranges Is Nothing Then
                 If dialysisranges.Rows.Count > 0 Then
                     strContent.AppendLine("<h2 class='PrintSubTitle'>Dialysis Patient Record</h2>")
@@ -157,7 +157,7 @@ Partial Public Class EMR_PrintPreview
 
                             ' This makes one lookup per row that has an access type. Only the
                             ' first returned row's ASC_DESC is shown.
-                            tmpdtb = dialysis.GelAllAccessTypes(dvm("DPC_ACC_TYPE"))
+                            tmpdtb = dialysis.GetAllAccessTypes(dvm("DPC_ACC_TYPE"))
                             If Not tmpdtb Is Nothing AndAlso tmpdtb.Rows.Count > 0 Then
                                 strContent.AppendLine("<td style='white-space:wrap'>" & HttpUtility.HtmlEncode(tmpdtb.Rows(0)("ASC_DESC")) & "</td>")
                             Else
@@ -281,7 +281,7 @@ Partial Public Class EMR_PrintPreview
 
             ' This runs after the blanking above. Any placeholder it fills must therefore stay out
             ' of that list, or the token will already be gone.
-            HdSummeryDialyserUsage(templateContents)
+            HdSummaryDialyserUsage(templateContents)
 
             strContent.Clear()
             ' The filled template is rendered as markup, which is why the record values were

@@ -19,7 +19,7 @@ Partial Public Class EMR_PrintPreview
     ''' section is built, so an exception part-way leaves the earlier sections filled and the later
     ''' tokens as they were.
     ''' </summary>
-    Private Sub HdSummeryPlan(ByRef _FileData As String)
+    Private Sub HdSummaryPlan(ByRef _FileData As String)
         Dim _dialysisPlan As New DataTable
         Dim _dialysisBll As New DialysisBLL
         Dim strBuild As New StringBuilder

@@ -10,7 +10,7 @@ Partial Class EMR_PrintPreview
     ''' post-assessment row the placeholder is replaced by an empty string, so the raw token never
     ''' prints. On an exception the placeholder is left unchanged.
     ''' </summary>
-    Private Sub HdSummeryPostAssessmentReading(ByRef _FileData As String)
+    Private Sub HdSummaryPostAssessmentReading(ByRef _FileData As String)
         Dim objDialBLL As New DialysisBLL
         Dim dtPostAssessment As New DataTable
         Dim strBf As New System.Text.StringBuilder

@@ -17,7 +17,7 @@ Partial Class EMR_PrintPreview
     ''' section with no data replaces its placeholder with an empty string. If an exception occurs,
     ''' it is logged and swallowed, so any placeholder not yet replaced stays in _FileData.
     ''' </summary>
-    Private Sub HdSummeryPrescription(ByRef _FileData As String)
+    Private Sub HdSummaryPrescription(ByRef _FileData As String)
         Dim obj As New DataTable
         Dim objBll As New Cylaza.Sysatro.CAS.Domain.DialysisBLL
         Dim strBuildTable As New StringBuilder

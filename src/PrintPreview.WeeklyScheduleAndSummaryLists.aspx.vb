@@ -11,7 +11,7 @@ Partial Public Class EMR_PrintPreview
     Inherits System.Web.UI.Page
 #Region "Weekly HD Schedule  "
 
-    Private Sub LoadWeakleyScheduleReport()
+    Private Sub LoadWeeklyScheduleReport()
         _genFn = New GenFunction
 
         Dim _StringBuilder As New StringBuilder
@@ -92,7 +92,7 @@ Partial Public Class EMR_PrintPreview
                         startingDateTime = iterativeDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & startingTime & ""
                         endingDateTime = iterativeDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & endingTime & ""
 
-                        dtApmntList = _DialysisBll.GetAppinmentSheduleForReportDt("  DB.DBD_BOOKFRMTIME >= TO_DATE ('" & startingDateTime.Trim & "', 'dd/MM/yyyy HH12:MI AM') and  DB.DBD_BOOKFRMTIME <= TO_DATE ('" & endingDateTime.Trim & "', 'dd/MM/yyyy HH12:MI AM')  ")
+                        dtApmntList = _DialysisBll.GetAppointmentScheduleForReportDt("  DB.DBD_BOOKFRMTIME >= TO_DATE ('" & startingDateTime.Trim & "', 'dd/MM/yyyy HH12:MI AM') and  DB.DBD_BOOKFRMTIME <= TO_DATE ('" & endingDateTime.Trim & "', 'dd/MM/yyyy HH12:MI AM')  ")
 
                         If dtApmntList.Rows.Count > 0 Then
                             Dim rowTR1 As DataRow
@@ -150,26 +150,26 @@ Partial Public Class EMR_PrintPreview
 #End Region
 
 
-#Region "Summery"
-    Private Sub HdSummeryCommorbidities(ByRef _FileData As String)
+#Region "Summary"
+    Private Sub HdSummaryComorbidities(ByRef _FileData As String)
         Dim _CommorbiditiesTable As New DataTable
         Dim _DialysisBll As New DialysisBLL
         Dim _StringBuilder As New StringBuilder
         Try
-            Dim _CommorbiditiesDetailTable As New DataTable
+            Dim _ComorbiditiesDetailTable As New DataTable
             Dim _Description As String
 
-            _CommorbiditiesDetailTable = New DialysisBLL().GetPatientCommorbidities(Request("Pt_No"))
-            If _CommorbiditiesDetailTable.Rows.Count > 0 Then
+            _ComorbiditiesDetailTable = New DialysisBLL().GetPatientComorbidities(Request("Pt_No"))
+            If _ComorbiditiesDetailTable.Rows.Count > 0 Then
                 _StringBuilder.Clear()
 
                 _StringBuilder.AppendLine("<h2 class='PrintSubTitle'>Comorbidities</h2>")
                 _StringBuilder.AppendLine("<table style='width: 100%;' class='CommonTable'>")
                 _StringBuilder.AppendLine("<tr>")
-                For Each rowTR2 As DataRow In _CommorbiditiesDetailTable.Rows()
+                For Each rowTR2 As DataRow In _ComorbiditiesDetailTable.Rows()
                     _StringBuilder.AppendLine("<td>")
-                    Dim _CommorbiditiesMaster As DataTable = New DialysisBLL().GetCommorbidities()
-                    _Description = HtmlText(_CommorbiditiesMaster.Select("[CBC_CODE]='" & rowTR2("CBC_CODE").ToString() & "'")(0)("CBC_DESCRIPTION").ToString())
+                    Dim _ComorbiditiesMaster As DataTable = New DialysisBLL().GetComorbidities()
+                    _Description = HtmlText(_ComorbiditiesMaster.Select("[CBC_CODE]='" & rowTR2("CBC_CODE").ToString() & "'")(0)("CBC_DESCRIPTION").ToString())
                     If rowTR2("PCC_STATUS") = "Y" Then
                         _StringBuilder.AppendLine("<input type='checkbox' disabled='disabled' checked='checked' id='chk" & _Description & "' />")
                     Else
@@ -190,7 +190,7 @@ Partial Public Class EMR_PrintPreview
         End Try
     End Sub
 
-    Private Sub HdSummeryVaccination(ByRef _FileData As String)
+    Private Sub HdSummaryVaccination(ByRef _FileData As String)
         Dim _DialysisBll As New DialysisBLL
         Dim _StringBuilder As New StringBuilder
         Try
@@ -258,7 +258,7 @@ Partial Public Class EMR_PrintPreview
     End Sub
 
 
-    Private Sub HdSummeryDialyserUsage(ByRef _FileData As String)
+    Private Sub HdSummaryDialyserUsage(ByRef _FileData As String)
         Dim _ScheduleReviewTable As New DataTable
         Dim _DialysisBll As New DialysisBLL
         Dim _StringBuilder As New StringBuilder

@@ -63,7 +63,7 @@ Partial Public Class EMR_PrintPreview
                 imgbtnclose.Visible = False
 
             ElseIf PageName = "DL_WEEKLYSCHEDULE" Then
-                LoadWeakleyScheduleReport()
+                LoadWeeklyScheduleReport()
 
             End If
 
@@ -211,15 +211,15 @@ dtPat.Rows(0).Item("PTC_LOADD2").ToString))
             _genFn.HospitalInformation(FileData, "")
             PatientDetails(FileData)
 
-            HdSummeryPrescription(FileData)
-            HdSummeryCommorbidities(FileData)
+            HdSummaryPrescription(FileData)
+            HdSummaryComorbidities(FileData)
             previousDialInfoAndSubjective(FileData)
-            HdSummeryPlan(FileData)
-            HdSummeryMedication(FileData)
-            HdSummeryFlowSheetReading(FileData)
-            HdSummeryPostAssessmentReading(FileData)
-            HdSummeryVaccination(FileData)
-            HdSummeryDialyserUsage(FileData)
+            HdSummaryPlan(FileData)
+            HdSummaryMedication(FileData)
+            HdSummaryFlowSheetReading(FileData)
+            HdSummaryPostAssessmentReading(FileData)
+            HdSummaryVaccination(FileData)
+            HdSummaryDialyserUsage(FileData)
 
             FileData = FileData.Replace("[HDPatientRecord]", "")
             FileData = FileData.Replace("[HDInvestigations]", "")

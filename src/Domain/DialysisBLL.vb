@@ -26,11 +26,11 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return Fill("SELECT * FROM dialysis_prescription WHERE pt_no = @p0 AND dp_slno = @p1", ptNo, dpSlno)
         End Function
 
-        Public Function GetPatientCommorbidities(ByVal ptNo As String) As DataTable
+        Public Function GetPatientComorbidities(ByVal ptNo As String) As DataTable
             Return Fill("SELECT cbc_code, pcc_status FROM patient_comorbidity WHERE pt_no = @p0 ORDER BY cbc_code", ptNo)
         End Function
 
-        Public Function GetCommorbidities() As DataTable
+        Public Function GetComorbidities() As DataTable
             Return Fill("SELECT cbc_code, cbc_description FROM comorbidity ORDER BY cbc_code")
         End Function
 
@@ -60,7 +60,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return Fill("SELECT htc_code, htc_decription FROM heparin_type ORDER BY htc_code")
         End Function
 
-        Public Function GelAllAccessTypes(ByVal code As String) As DataTable
+        Public Function GetAllAccessTypes(ByVal code As String) As DataTable
             Return Fill("SELECT asc_code, asc_desc FROM access_type WHERE asc_code = @p0", code)
         End Function
 
@@ -107,7 +107,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
         End Function
 
         ''' <summary>A row for each of the patient's sessions from the first day to the end of the last, in date order.</summary>
-        Public Function GetdialysisRecords(ByVal ptNo As String, ByVal fromDate As Date, ByVal toDate As Date) As DataTable
+        Public Function GetDialysisRecords(ByVal ptNo As String, ByVal fromDate As Date, ByVal toDate As Date) As DataTable
             Return Fill("SELECT v.dvd_date, v.dv_slno, v.dtc_desc, v.dvn_ldreuseno, pl.dpc_bathcond, a.hpc_bleedfluidloss, pl.dpc_acc_type, " &
                         "pl.dpn_obprewgt, a.hpn_ldprewgt, pl.dpn_obsbp, pl.dpn_obdbp, a.hpn_ldsbp, a.hpn_lddbp, pl.dpc_edema, pr.dpn_dryweight, " &
                         "pl.dpn_duration, pl.dpn_conductivity, pl.dpc_dialysatekplus, a.hpc_uftaken, a.hpn_heparinqty, a.hpn_epo, a.hpn_iron, " &
@@ -128,7 +128,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
         End Function
 
         ''' <summary>The bookings that meet the caller's condition, which names the booking table DB.</summary>
-        Public Function GetAppinmentSheduleForReportDt(ByVal condition As String) As DataTable
+        Public Function GetAppointmentScheduleForReportDt(ByVal condition As String) As DataTable
             Return Fill("SELECT s.dsc_desc, p.ptc_ptname AS patname, to_char(DB.dbd_bookfrmtime, 'HH12:MI AM') AS stime, DB.equipment " &
                         "FROM dialysis_booking DB JOIN patient p ON p.pt_no = DB.pt_no LEFT JOIN dialysis_session s ON s.dsc_code = DB.dsc_code " &
                         "WHERE " & condition & " ORDER BY DB.dbd_bookfrmtime")
