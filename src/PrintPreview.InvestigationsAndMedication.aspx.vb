@@ -15,7 +15,7 @@ Partial Public Class EMR_PrintPreview
 
 
     Private Sub LoadPatientWiseHDInvestTreatments()
-        Dim _Date As Date, _toDate As DateTime
+        Dim fromDate As Date, toDate As DateTime
         Dim mSQLCrit As Criteria
         Dim _dt As DataTable = New DataTable()
         Dim str As String = ""
@@ -29,16 +29,16 @@ Partial Public Class EMR_PrintPreview
         mSQLCrit = New Criteria()
         Dim _lstfeedBackDetl As New List(Of FeedBackFormDetlDto)
 
-        Dim dilysiss As DialysisBLL = New DialysisBLL()
+        Dim dialysis As DialysisBLL = New DialysisBLL()
 
         Dim labFn As LabResultBLL = New LabResultBLL()
 
-        _genFn.ConvertToDate(hidFdte.Value, _Date, "dd/MM/yyyy")
-        _genFn.ConvertToDate(hidTdte.Value, _toDate, "dd/MM/yyyy")
+        _genFn.ConvertToDate(hidFdte.Value, fromDate, "dd/MM/yyyy")
+        _genFn.ConvertToDate(hidTdte.Value, toDate, "dd/MM/yyyy")
 
 
-        lblFrom.InnerHtml = _Date.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-        lblTo.InnerHtml = _toDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+        lblFrom.InnerHtml = fromDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+        lblTo.InnerHtml = toDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
 
         objStrBuilder.Append("<style type='text/css'>" &
             "border-collapse: collapse; border-spacing: 0;width: 100%;float: left;" &
@@ -69,21 +69,21 @@ Partial Public Class EMR_PrintPreview
             ' PrintAreaDiv is left as it was.
             If hidFdte.Value <> "" And hidTdte.Value <> "" And Request("Pt_No") <> "" Then
 
-                If _genFn.ConvertToDate(hidFdte.Value, _Date, "dd/MM/yyyy") Then
+                If _genFn.ConvertToDate(hidFdte.Value, fromDate, "dd/MM/yyyy") Then
 
                 End If
-                If _genFn.ConvertToDate(hidTdte.Value, _toDate, "dd/MM/yyyy") Then
+                If _genFn.ConvertToDate(hidTdte.Value, toDate, "dd/MM/yyyy") Then
 
                 End If
 
                 ' Equal dates are accepted, giving a one-day report. Exit Sub leaves before the
                 ' datepick script at the end of the Try is registered.
-                If _Date > _toDate Then
+                If fromDate > toDate Then
                     _genFn.RunScript(Me, "ShowError('Warning','From Date Must Be Less Than To Date ');", True)
                     Exit Sub
                 End If
 
-                dtPatMedDiagnosis = dilysiss.GetDialysisTests(Request("Pt_No"), _Date, _toDate, "")
+                dtPatMedDiagnosis = dialysis.GetDialysisTests(Request("Pt_No"), fromDate, toDate, "")
 
                 Dim dtInvTreatmentsDate As DataTable = New DataTable()
 
@@ -220,7 +220,7 @@ Partial Public Class EMR_PrintPreview
 
 
     Private Sub HdSummaryMedication(ByRef _FileData As String)
-        Dim _dilysBLL As DialysisBLL = New DialysisBLL()
+        Dim _dialysisBll As DialysisBLL = New DialysisBLL()
         Dim dtMeds As DataTable = New DataTable()
         Dim objStrBuilder As StringBuilder = New StringBuilder()
         Dim users As String
@@ -228,7 +228,7 @@ Partial Public Class EMR_PrintPreview
         Try
             ' Medication is read for the VisitNo in the query string, not for the chosen date
             ' range.
-            dtMeds = _dilysBLL.getDialMedication(Request("VisitNo"))
+            dtMeds = _dialysisBll.getDialMedication(Request("VisitNo"))
 
             ' This extra column holds the staff name looked up from DMC_USERCODE for each row.
             dtMeds.Columns.Add("User")
@@ -240,7 +240,7 @@ Partial Public Class EMR_PrintPreview
                     ' both skip the lookup. Their "User" stays DBNull and prints as "--".
                     If drw("DMC_USERCODE").ToString().Trim().Length > 0 Then
 
-                        users = _dilysBLL.GetUser(drw("DMC_USERCODE").ToString())
+                        users = _dialysisBll.GetUser(drw("DMC_USERCODE").ToString())
                         drw("User") = users
                     End If
                     dtMeds.AcceptChanges()

@@ -27,8 +27,8 @@ Partial Public Class EMR_PrintPreview
         Dim feedback As PatientFeedBackBLL
         Dim fbackheaddto As FeedBackFormDto
         Dim strContent As New StringBuilder
-        Dim sgDte As DateTime
-        Dim egDte As DateTime
+        Dim fromDate As DateTime
+        Dim toDate As DateTime
         Dim genFn As New GenFunction()
         feedback = New PatientFeedBackBLL()
         fbackheaddto = New FeedBackFormDto()
@@ -36,12 +36,12 @@ Partial Public Class EMR_PrintPreview
         LdetList = New List(Of FeedBackFormDetlDto)
         dialysis = New DialysisBLL
         labresult = New LabResultBLL
-        _genFn.ConvertToDate(hidFdte.Value, sgDte, "dd/MM/yyyy")
-        _genFn.ConvertToDate(hidTdte.Value, egDte, "dd/MM/yyyy")
+        _genFn.ConvertToDate(hidFdte.Value, fromDate, "dd/MM/yyyy")
+        _genFn.ConvertToDate(hidTdte.Value, toDate, "dd/MM/yyyy")
         ' The labels are filled before any validation and use the invariant culture, so the
         ' day/month order does not follow the server culture.
-        lblFrom.InnerHtml = sgDte.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-        lblTo.InnerHtml = egDte.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+        lblFrom.InnerHtml = fromDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+        lblTo.InnerHtml = toDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
         strContent.Append("")
         Try
             Dim streader As StreamReader
@@ -61,7 +61,7 @@ Partial Public Class EMR_PrintPreview
             PatientDetails(templateContents, "PR")
 
             Dim dvm As DataRow
-            Dim wknt As Integer
+            Dim rowIndex As Integer
 
             strContent.Clear()
             ' In Visual Basic a missing Pt_No value compares equal to "", so an absent patient
@@ -70,21 +70,21 @@ Partial Public Class EMR_PrintPreview
             If hidFdte.Value = "" Or hidTdte.Value = "" Or Request("Pt_No") = "" Then
                 Exit Sub
             End If
-            If _genFn.ConvertToDate(hidFdte.Value, sgDte, "dd/MM/yyyy") Then
+            If _genFn.ConvertToDate(hidFdte.Value, fromDate, "dd/MM/yyyy") Then
 
             End If
-            If _genFn.ConvertToDate(hidTdte.Value, egDte, "dd/MM/yyyy") Then
+            If _genFn.ConvertToDate(hidTdte.Value, toDate, "dd/MM/yyyy") Then
 
             End If
             ' Equal dates pass. Only a From date later than the To date is rejected, with a client
             ' warning and no summary.
-            If sgDte > egDte Then
+            If fromDate > toDate Then
                 _genFn.RunScript(Me, "ShowError('Warning','From Date Must Be Less Than To Date ');", True)
                 Exit Sub
             End If
 
             Dim dialysisranges As DataTable
-            dialysisranges = dialysis.GetDialysisRecords(Request("Pt_No"), sgDte, egDte)
+            dialysisranges = dialysis.GetDialysisRecords(Request("Pt_No"), fromDate, toDate)
             If Not dialysisranges Is Nothing Then
                 If dialysisranges.Rows.Count > 0 Then
                     strContent.AppendLine("<h2 class='PrintSubTitle'>Dialysis Patient Record</h2>")
@@ -114,8 +114,8 @@ Partial Public Class EMR_PrintPreview
                     strContent.AppendLine("</tr>")
                     ' Each data row must emit its cells in the same order as the 21 header cells
                     ' above, or the values slide under the wrong headings.
-                    For wknt = 0 To dialysisranges.Rows.Count - 1
-                        dvm = dialysisranges.Rows(wknt)
+                    For rowIndex = 0 To dialysisranges.Rows.Count - 1
+                        dvm = dialysisranges.Rows(rowIndex)
                         strContent.AppendLine("<tr>")
                         If Not IsDBNull(dvm("DVD_DATE")) Then
                             ' The same dd/MM/yyyy invariant format as the range labels keeps row
@@ -126,7 +126,7 @@ Partial Public Class EMR_PrintPreview
                         End If
                         ' SN is the 1-based position in the result set, not a stored value: the
                         ' third row prints 3.
-                        strContent.AppendLine("<td style='white-space:wrap'>" & (wknt + 1).ToString & "</td>")
+                        strContent.AppendLine("<td style='white-space:wrap'>" & (rowIndex + 1).ToString & "</td>")
                         If Not IsDBNull(dvm("DTC_DESC")) Then
                             ' Stored text is HTML-encoded so that characters such as < or & in a
                             ' value cannot break the table markup.
@@ -153,13 +153,13 @@ Partial Public Class EMR_PrintPreview
                             strContent.AppendLine("<td>NIL</td>")
                         End If
                         If Not IsDBNull(dvm("DPC_ACC_TYPE")) Then
-                            Dim tmpdtb As DataTable
+                            Dim accessTypes As DataTable
 
                             ' This makes one lookup per row that has an access type. Only the
                             ' first returned row's ASC_DESC is shown.
-                            tmpdtb = dialysis.GetAllAccessTypes(dvm("DPC_ACC_TYPE"))
-                            If Not tmpdtb Is Nothing AndAlso tmpdtb.Rows.Count > 0 Then
-                                strContent.AppendLine("<td style='white-space:wrap'>" & HttpUtility.HtmlEncode(tmpdtb.Rows(0)("ASC_DESC")) & "</td>")
+                            accessTypes = dialysis.GetAllAccessTypes(dvm("DPC_ACC_TYPE"))
+                            If Not accessTypes Is Nothing AndAlso accessTypes.Rows.Count > 0 Then
+                                strContent.AppendLine("<td style='white-space:wrap'>" & HttpUtility.HtmlEncode(accessTypes.Rows(0)("ASC_DESC")) & "</td>")
                             Else
                                 strContent.AppendLine("<td></td>")
                             End If

@@ -195,7 +195,7 @@ Partial Public Class EMR_PrintPreview
 
                     Dim _dtStaff As DataTable = New DialysisBLL().GetDialysisStaff("", "")
                     Dim _avCannulated As String = ""
-                    Dim _priminDoneBy As String = ""
+                    Dim _primingDoneBy As String = ""
                     Dim _catheterPreparedBy As String = ""
                     If Not IsDBNull(.Rows(0)("HDC_AVCANNULATEDBY")) AndAlso Not IsNothing(_dtStaff) Then
                         ' Only the first staff row whose ST_CODE matches is used. A null code or a
@@ -220,7 +220,7 @@ Partial Public Class EMR_PrintPreview
                         Dim drs As DataRow() = _dtStaff.Select("[ST_CODE]='" & (.Rows(0)("HDC_PRIMINGDONEBY")) & "'")
                         If Not IsNothing(drs) Then
                             If drs.Count > 0 Then
-                                _priminDoneBy = drs(0)("STC_DESC").ToString
+                                _primingDoneBy = drs(0)("STC_DESC").ToString
                             End If
                         End If
                     End If
@@ -237,7 +237,7 @@ Partial Public Class EMR_PrintPreview
                     strBuild.AppendLine("<td>")
                     strBuild.AppendLine("Priming Done By </td>")
                     strBuild.AppendLine("<td>")
-                    strBuild.AppendLine("" & HttpUtility.HtmlEncode(_priminDoneBy) & "")
+                    strBuild.AppendLine("" & HttpUtility.HtmlEncode(_primingDoneBy) & "")
                     strBuild.AppendLine("</td>")
                     strBuild.AppendLine("</tr>")
 
@@ -488,14 +488,14 @@ Partial Public Class EMR_PrintPreview
                     ' The heparin type description is found by matching HTC_CODE against the full
                     ' type list. Only the first match is used.
                     _dtHeparinTypes = _dialysisBll.GetHeparinTypes()
-                    Dim _implantDetail As String = ""
+                    Dim _heparinType As String = ""
                     If IsDBNull(.Rows(0)("HTC_CODE")) = False Then
-                        _implantDetail = _dtHeparinTypes.Select("[HTC_CODE]='" & .Rows(0)("HTC_CODE") & "'")(0)("HTC_DECRIPTION")
+                        _heparinType = _dtHeparinTypes.Select("[HTC_CODE]='" & .Rows(0)("HTC_CODE") & "'")(0)("HTC_DECRIPTION")
                     End If
 
-                    ' _implantDetail starts as an empty string, so a plan with no heparin type
+                    ' _heparinType starts as an empty string, so a plan with no heparin type
                     ' code prints a blank cell.
-                    strBuild.AppendLine("" & "" & HttpUtility.HtmlEncode(Convert.ToString(IIf(Not IsNothing(_implantDetail), _implantDetail, "--"))))
+                    strBuild.AppendLine("" & "" & HttpUtility.HtmlEncode(Convert.ToString(IIf(Not IsNothing(_heparinType), _heparinType, "--"))))
                     strBuild.AppendLine("</td>")
 
                     strBuild.AppendLine("</tr>")

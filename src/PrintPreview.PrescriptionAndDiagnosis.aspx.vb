@@ -23,7 +23,7 @@ Partial Class EMR_PrintPreview
         Dim strBuildTable As New StringBuilder
         Dim GenFun As New GenFunction
         Try
-            Dim strBoodgroup As String = ""
+            Dim strBloodGroup As String = ""
             Dim objd As New DataTable
             ' Only the first visit row is used. If the visit lookup returns no rows, obj stays the
             ' empty DataTable created above, and the prescription section is blanked below.
@@ -31,7 +31,7 @@ Partial Class EMR_PrintPreview
             If objd.Rows.Count > 0 Then
                 ' Blood group comes from the visit row, not the prescription row. A null alias
                 ' becomes an empty string, so the Blood Group cell shows nothing rather than "--".
-                strBoodgroup = IIf(IsDBNull(objd.Rows(0).Item("bgc_alias")), "", objd.Rows(0).Item("bgc_alias"))
+                strBloodGroup = IIf(IsDBNull(objd.Rows(0).Item("bgc_alias")), "", objd.Rows(0).Item("bgc_alias"))
                 ' Prescriptions are looked up by patient number and by the DP_SLNO of the first
                 ' visit row.
                 obj = objBll.GetPrescriptions(0, Request("Pt_No"), objd.Rows(0).Item("DP_SLNO"))
@@ -337,7 +337,7 @@ Partial Class EMR_PrintPreview
                 strBuildTable.AppendLine("<td>")
                 ' Append rather than AppendLine keeps the encoded blood group directly against the
                 ' closing tag.
-                strBuildTable.Append("" & HttpUtility.HtmlEncode(strBoodgroup.Trim) & "")
+                strBuildTable.Append("" & HttpUtility.HtmlEncode(strBloodGroup.Trim) & "")
                 strBuildTable.AppendLine("</td>")
                 strBuildTable.AppendLine("<td>")
                 strBuildTable.AppendLine("</td>")

@@ -259,14 +259,14 @@ Partial Public Class EMR_PrintPreview
 
 
     Private Sub HdSummaryDialyserUsage(ByRef _FileData As String)
-        Dim _ScheduleReviewTable As New DataTable
+        Dim _DialyserUsageTable As New DataTable
         Dim _DialysisBll As New DialysisBLL
         Dim _StringBuilder As New StringBuilder
         Try
 
-            _ScheduleReviewTable = New DialysisBLL().GetSavedDialysateData(Request("VisitNo"), "")
+            _DialyserUsageTable = New DialysisBLL().GetSavedDialysateData(Request("VisitNo"), "")
 
-            If _ScheduleReviewTable.Rows.Count > 0 Then
+            If _DialyserUsageTable.Rows.Count > 0 Then
 
                 _StringBuilder.AppendLine("<h2 class='PrintSubTitle'>Dialyser Usage</h2>")
                 _StringBuilder.AppendLine("<table style='width: 100%;' class='CommonTable'>")
@@ -286,7 +286,7 @@ Partial Public Class EMR_PrintPreview
                 _StringBuilder.AppendLine("<td>")
                 _StringBuilder.AppendLine("Date</td>")
                 _StringBuilder.AppendLine("</tr>")
-                For Each rowTR As DataRow In _ScheduleReviewTable.Rows()
+                For Each rowTR As DataRow In _DialyserUsageTable.Rows()
                     _StringBuilder.AppendLine("<tr>")
                     _StringBuilder.AppendLine("<td>")
                     _StringBuilder.AppendLine("" & HtmlText(rowTR("DBC_DESC")) & "</td>")

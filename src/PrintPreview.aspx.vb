@@ -230,18 +230,18 @@ dtPat.Rows(0).Item("PTC_LOADD2").ToString))
                 divTools.Visible = False
             ElseIf Request("Type") = "SP" Then
                 FileData = FileData.Replace("[DisValue]", "")
-                Dim pdfGenerator_Renamed As New PDFGenerator
-                pdfGenerator_Renamed.SourceHtmlString = FileData
+                Dim pdfGenerator As New PDFGenerator
+                pdfGenerator.SourceHtmlString = FileData
                 Dim filename As String = "Dialysis_" + DateTime.Now.ToString("dd_MM_yy_HH_mm_ss") + ".pdf"
                 Response.ContentType = "application/pdf"
                 Response.AddHeader("content-disposition", "inline;filename=" + filename)
-                Response.Write(pdfGenerator_Renamed.GeneratePdfDocument(True))
-                Dim uu = pdfGenerator_Renamed.ErrorString
-                If pdfGenerator_Renamed.ErrorString <> "" Then
-                    objGenn.AddToLogFile("LoadDialysisSummary ; Method Name : " & System.Reflection.MethodBase.GetCurrentMethod().Name & ", Exception Name: " & pdfGenerator_Renamed.ErrorString, Nothing, "", "")
+                Response.Write(pdfGenerator.GeneratePdfDocument(True))
+                Dim uu = pdfGenerator.ErrorString
+                If pdfGenerator.ErrorString <> "" Then
+                    objGenn.AddToLogFile("LoadDialysisSummary ; Method Name : " & System.Reflection.MethodBase.GetCurrentMethod().Name & ", Exception Name: " & pdfGenerator.ErrorString, Nothing, "", "")
                     objGenn.AddToLogFile("LoadDialysisSummary ; Method Name : " & System.Reflection.MethodBase.GetCurrentMethod().Name & ", Html Content: " & FileData, Nothing, "", "")
                 End If
-                pdfGenerator_Renamed.DebugMode = False
+                pdfGenerator.DebugMode = False
             Else
 
                 FileData = FileData.Replace("[DisValue]", "")
