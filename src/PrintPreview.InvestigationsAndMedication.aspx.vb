@@ -16,22 +16,14 @@ Partial Public Class EMR_PrintPreview
 
     Private Sub LoadPatientWiseHDInvestTreatments()
         Dim fromDate As Date, toDate As DateTime
-        Dim mSQLCrit As Criteria
-        Dim _dt As DataTable = New DataTable()
         Dim str As String = ""
 
         Dim sr As StreamReader
         Dim objStrBuilder As StringBuilder = New StringBuilder()
         Dim _genFunctions As GenFunction = New GenFunction()
 
-        Dim _feedbackBLL As New PatientFeedBackBLL()
-        Dim _feedbackDto As New FeedBackFormDto()
-        mSQLCrit = New Criteria()
-        Dim _lstfeedBackDetl As New List(Of FeedBackFormDetlDto)
 
         Dim dialysis As DialysisBLL = New DialysisBLL()
-
-        Dim labFn As LabResultBLL = New LabResultBLL()
 
         _genFn.ConvertToDate(hidFdte.Value, fromDate, "dd/MM/yyyy")
         _genFn.ConvertToDate(hidTdte.Value, toDate, "dd/MM/yyyy")
@@ -63,18 +55,9 @@ Partial Public Class EMR_PrintPreview
 
 
             Dim dtPatMedDiagnosis As DataTable = New DataTable()
-            Dim LabData As DataTable = New DataTable()
-            Dim strTime As String = ""
             ' The summary is built only when both dates and Pt_No are present. Otherwise
             ' PrintAreaDiv is left as it was.
             If hidFdte.Value <> "" And hidTdte.Value <> "" And Request("Pt_No") <> "" Then
-
-                If _genFn.ConvertToDate(hidFdte.Value, fromDate, "dd/MM/yyyy") Then
-
-                End If
-                If _genFn.ConvertToDate(hidTdte.Value, toDate, "dd/MM/yyyy") Then
-
-                End If
 
                 ' Equal dates are accepted, giving a one-day report. Exit Sub leaves before the
                 ' datepick script at the end of the Try is registered.
@@ -85,8 +68,6 @@ Partial Public Class EMR_PrintPreview
 
                 dtPatMedDiagnosis = dialysis.GetDialysisTests(Request("Pt_No"), fromDate, toDate, "")
 
-                Dim dtInvTreatmentsDate As DataTable = New DataTable()
-
 
                 Dim items = New List(Of String)
                 For i As Integer = 0 To dtPatMedDiagnosis.Rows.Count - 1
@@ -94,7 +75,7 @@ Partial Public Class EMR_PrintPreview
                 Next
                 ' Dates are compared as dd/MM/yyyy strings, so two results taken on the same day
                 ' at different times share one column.
-                Dim uniqueItems = items.Select(Function(x) x).Distinct().ToList()
+                Dim uniqueItems = items.Distinct().ToList()
 
                 If uniqueItems.Count > 0 Then
 
@@ -128,7 +109,7 @@ Partial Public Class EMR_PrintPreview
                         For j As Integer = 0 To uniqueItems.Count - 1
                             ' Both sides come from GetDateString with the same format, so plain
                             ' string equality matches a day.
-                            If Datestr = uniqueItems(j).ToString Then
+                            If Datestr = uniqueItems(j) Then
                                 If Not IsDBNull(dtPatMedDiagnosis.Rows(k)("tsn_result")) Then
                                     If Not IsDBNull(dtPatMedDiagnosis.Rows(k)("TSN_FROM_NORM")) Then
                                         If Not IsDBNull(dtPatMedDiagnosis.Rows(k)("TSC_UNITS")) Then
@@ -223,7 +204,6 @@ Partial Public Class EMR_PrintPreview
         Dim _dialysisBll As DialysisBLL = New DialysisBLL()
         Dim dtMeds As DataTable = New DataTable()
         Dim objStrBuilder As StringBuilder = New StringBuilder()
-        Dim users As String
 
         Try
             ' Medication is read for the VisitNo in the query string, not for the chosen date
@@ -240,8 +220,7 @@ Partial Public Class EMR_PrintPreview
                     ' both skip the lookup. Their "User" stays DBNull and prints as "--".
                     If drw("DMC_USERCODE").ToString().Trim().Length > 0 Then
 
-                        users = _dialysisBll.GetUser(drw("DMC_USERCODE").ToString())
-                        drw("User") = users
+                        drw("User") = _dialysisBll.GetUser(drw("DMC_USERCODE").ToString())
                     End If
                     dtMeds.AcceptChanges()
                 Next

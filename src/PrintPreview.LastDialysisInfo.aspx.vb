@@ -29,7 +29,7 @@ Partial Public Class EMR_PrintPreview
 
                 ' Previous-session details are looked up by the visit's patient number and serial.
                 ' They are used only as a fallback when a visit field is DBNull.
-                dtPreviousDialDetails = objDBLL.GetPreviousDialDetails(CStr(dtVisitDialInfo.Rows(0)("PT_NO")), CStr(dtVisitDialInfo.Rows(0)("Dv_Slno")))
+                dtPreviousDialDetails = objDBLL.GetPreviousDialDetails(CStr(dtVisitDialInfo.Rows(0)("PT_NO")), dtVisitDialInfo.Rows(0)("Dv_Slno"))
                 strHTML.Clear()
                 strHTML.AppendLine("<h2 class='PrintSubTitle'>Last Dialysis Info</h2>")
                 strHTML.AppendLine("<table style='width: 100%;' class='CommonTable' >")

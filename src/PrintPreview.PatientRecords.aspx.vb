@@ -18,31 +18,18 @@ Partial Public Class EMR_PrintPreview
     ''' </summary>
     Private Sub LoadHDPatientRecords()
         '  this add for Hemodialysis Summary Printing
-        Dim dt As New Data.DataTable
         Dim templateContents As String = ""
         Dim dialysis As DialysisBLL
-        Dim labresult As LabResultBLL
-        Dim FCommand As Criteria
-        Dim LdetList As List(Of FeedBackFormDetlDto)
-        Dim feedback As PatientFeedBackBLL
-        Dim fbackheaddto As FeedBackFormDto
         Dim strContent As New StringBuilder
         Dim fromDate As DateTime
         Dim toDate As DateTime
-        Dim genFn As New GenFunction()
-        feedback = New PatientFeedBackBLL()
-        fbackheaddto = New FeedBackFormDto()
-        FCommand = New Criteria
-        LdetList = New List(Of FeedBackFormDetlDto)
         dialysis = New DialysisBLL
-        labresult = New LabResultBLL
         _genFn.ConvertToDate(hidFdte.Value, fromDate, "dd/MM/yyyy")
         _genFn.ConvertToDate(hidTdte.Value, toDate, "dd/MM/yyyy")
         ' The labels are filled before any validation and use the invariant culture, so the
         ' day/month order does not follow the server culture.
         lblFrom.InnerHtml = fromDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
         lblTo.InnerHtml = toDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-        strContent.Append("")
         Try
             Dim streader As StreamReader
             Dim fi As FileInfo
@@ -69,12 +56,6 @@ Partial Public Class EMR_PrintPreview
             ' area without the template, though the date labels above are already filled.
             If hidFdte.Value = "" Or hidTdte.Value = "" Or Request("Pt_No") = "" Then
                 Exit Sub
-            End If
-            If _genFn.ConvertToDate(hidFdte.Value, fromDate, "dd/MM/yyyy") Then
-
-            End If
-            If _genFn.ConvertToDate(hidTdte.Value, toDate, "dd/MM/yyyy") Then
-
             End If
             ' Equal dates pass. Only a From date later than the To date is rejected, with a client
             ' warning and no summary.
@@ -191,8 +172,6 @@ Partial Public Class EMR_PrintPreview
                         Else
                             strContent.AppendLine("<td></td>")
                         End If
-                        Dim uselist As String
-                        uselist = dialysis.checkdialobjstatus(dvm("dv_slno"), "E001")
                         If Not IsDBNull(dvm("DPC_EDEMA")) Then
                             strContent.AppendLine("<td style='white-space:wrap'>" & HttpUtility.HtmlEncode(dvm("DPC_EDEMA")) & "</td>")
                         Else

@@ -165,7 +165,6 @@ Partial Class EMR_PrintPreview
 
                 strBuildTable.AppendLine("<tr>")
                 strBuildTable.AppendLine("<td>")
-                Dim GenFun1 As New GenFunction
                 strBuildTable.AppendLine("<label for='chkHIBVYN'><b>HBsAg :</b></label>")
                 ' The same rule applies to each infection marker. A flag of "Y" shows Positive,
                 ' with the test date if one is present. Any other flag shows Negative only when a
@@ -177,7 +176,7 @@ Partial Class EMR_PrintPreview
                         ' The Trim check treats a whitespace-only date value the same as a missing
                         ' one.
                         If obj.Rows(0).Item("DPD_HBV_DATE").ToString().Trim().Length > 0 Then
-                            strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun1.GetDateString(obj.Rows(0).Item("DPD_HBV_DATE"), "dd/MM/yyyy"))
+                            strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun.GetDateString(obj.Rows(0).Item("DPD_HBV_DATE"), "dd/MM/yyyy"))
                         Else
                             strBuildTable.AppendLine("")
                         End If
@@ -187,7 +186,7 @@ Partial Class EMR_PrintPreview
                 ElseIf Not IsDBNull(obj.Rows(0).Item("DPD_HBV_DATE")) Then
                     If obj.Rows(0).Item("DPD_HBV_DATE").ToString().Trim().Length > 0 Then
                         strBuildTable.AppendLine(" Negative")
-                        strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun1.GetDateString(obj.Rows(0).Item("DPD_HBV_DATE"), "dd/MM/yyyy"))
+                        strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun.GetDateString(obj.Rows(0).Item("DPD_HBV_DATE"), "dd/MM/yyyy"))
                     Else
                         strBuildTable.AppendLine("")
                     End If
@@ -204,7 +203,7 @@ Partial Class EMR_PrintPreview
 
                     If Not IsDBNull(obj.Rows(0).Item("DPD_HCV_DATE")) Then
                         If obj.Rows(0).Item("DPD_HCV_DATE").ToString().Trim().Length > 0 Then
-                            strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun1.GetDateString(obj.Rows(0).Item("DPD_HCV_DATE"), "dd/MM/yyyy"))
+                            strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun.GetDateString(obj.Rows(0).Item("DPD_HCV_DATE"), "dd/MM/yyyy"))
                         Else
                             strBuildTable.AppendLine("")
                         End If
@@ -215,7 +214,7 @@ Partial Class EMR_PrintPreview
                     If obj.Rows(0).Item("DPD_HCV_DATE").ToString().Trim().Length > 0 Then
                         strBuildTable.AppendLine(" Negative")
 
-                        strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun1.GetDateString(obj.Rows(0).Item("DPD_HCV_DATE"), "dd/MM/yyyy"))
+                        strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun.GetDateString(obj.Rows(0).Item("DPD_HCV_DATE"), "dd/MM/yyyy"))
                     Else
                         strBuildTable.AppendLine("")
                     End If
@@ -233,7 +232,7 @@ Partial Class EMR_PrintPreview
                     strBuildTable.AppendLine(" Positive")
                     If Not IsDBNull(obj.Rows(0).Item("DPD_HIV_DATE")) Then
                         If obj.Rows(0).Item("DPD_HIV_DATE").ToString().Trim().Length > 0 Then
-                            strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun1.GetDateString(obj.Rows(0).Item("DPD_HIV_DATE"), "dd/MM/yyyy"))
+                            strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun.GetDateString(obj.Rows(0).Item("DPD_HIV_DATE"), "dd/MM/yyyy"))
                         Else
                             strBuildTable.AppendLine("")
                         End If
@@ -243,7 +242,7 @@ Partial Class EMR_PrintPreview
                 ElseIf Not IsDBNull(obj.Rows(0).Item("DPD_HIV_DATE")) Then
                     If obj.Rows(0).Item("DPD_HIV_DATE").ToString().Trim().Length > 0 Then
                         strBuildTable.AppendLine(" Negative")
-                        strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun1.GetDateString(obj.Rows(0).Item("DPD_HIV_DATE"), "dd/MM/yyyy"))
+                        strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun.GetDateString(obj.Rows(0).Item("DPD_HIV_DATE"), "dd/MM/yyyy"))
                     Else
                         strBuildTable.AppendLine("")
                     End If
@@ -262,7 +261,7 @@ Partial Class EMR_PrintPreview
                     strBuildTable.AppendLine(" Positive")
                     If Not IsDBNull(obj.Rows(0).Item("DPD_HBSAB_DATE")) Then
                         If obj.Rows(0).Item("DPD_HBSAB_DATE").ToString().Trim().Length > 0 Then
-                            strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun1.GetDateString(obj.Rows(0).Item("DPD_HBSAB_DATE"), "dd/MM/yyyy"))
+                            strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun.GetDateString(obj.Rows(0).Item("DPD_HBSAB_DATE"), "dd/MM/yyyy"))
                         Else
                             strBuildTable.AppendLine("")
                         End If
@@ -272,7 +271,7 @@ Partial Class EMR_PrintPreview
                 ElseIf Not IsDBNull(obj.Rows(0).Item("DPD_HBSAB_DATE")) Then
                     If obj.Rows(0).Item("DPD_HBSAB_DATE").ToString().Trim().Length > 0 Then
                         strBuildTable.AppendLine(" Negative")
-                        strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun1.GetDateString(obj.Rows(0).Item("DPD_HBSAB_DATE"), "dd/MM/yyyy"))
+                        strBuildTable.AppendLine("&nbsp;&nbsp;" & "Tested Date : " & GenFun.GetDateString(obj.Rows(0).Item("DPD_HBSAB_DATE"), "dd/MM/yyyy"))
                     Else
                         strBuildTable.AppendLine("")
                     End If

@@ -16,11 +16,8 @@ Partial Public Class EMR_PrintPreview
 
         Dim _StringBuilder As New StringBuilder
         Dim _DialysisBll As New DialysisBLL
-        Dim _LabResultBll As New LabResultBLL
         Dim _txtDate As Date
 
-
-        _StringBuilder.Append("")
         Try
 
             Dim filePath = Server.MapPath("~") & "\html\"
@@ -36,8 +33,7 @@ Partial Public Class EMR_PrintPreview
 
             _StringBuilder.Clear()
 
-            Dim dtReport, dtMaster As New DataTable
-            Dim _interval As String = ""
+            Dim dtReport As New DataTable
 
 
             divPeriod.Visible = False
@@ -97,7 +93,6 @@ Partial Public Class EMR_PrintPreview
                         If dtApmntList.Rows.Count > 0 Then
                             Dim rowTR1 As DataRow
                             For Each rowTR1 In dtApmntList.Rows()
-                                Dim sessDesc As String = rowTR1("DSC_DESC").ToString
                                 _StringBuilder.AppendLine("<tr><td  style='border-bottom:1px solid gray; padding:2px;'>")
                                 Dim _PatientName As String = ""
 
@@ -152,8 +147,6 @@ Partial Public Class EMR_PrintPreview
 
 #Region "Summary"
     Private Sub HdSummaryComorbidities(ByRef _FileData As String)
-        Dim _CommorbiditiesTable As New DataTable
-        Dim _DialysisBll As New DialysisBLL
         Dim _StringBuilder As New StringBuilder
         Try
             Dim _ComorbiditiesDetailTable As New DataTable
@@ -260,7 +253,6 @@ Partial Public Class EMR_PrintPreview
 
     Private Sub HdSummaryDialyserUsage(ByRef _FileData As String)
         Dim _DialyserUsageTable As New DataTable
-        Dim _DialysisBll As New DialysisBLL
         Dim _StringBuilder As New StringBuilder
         Try
 

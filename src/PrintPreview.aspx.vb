@@ -83,7 +83,6 @@ Partial Public Class EMR_PrintPreview
         Dim objPat As New PatientBLL
         Dim dtPat As New DataTable
         Dim objCriteria As New Criteria
-        Dim ExitVal As Boolean
         Dim PtDOb As String
         Dim oGenn As New GenFunction
         dtPat = objPat.GetPatientById(Request.Item("PT_NO"), "", "", "", "")
@@ -185,15 +184,7 @@ dtPat.Rows(0).Item("PTC_LOADD2").ToString))
     Private Sub LoadDialysisSummary()
 
         Dim FileData As String = ""
-        Dim dtInv As New DataTable
-        Dim stPrint As New StringBuilder
-        stPrint.Append("")
         Dim objGenn As New GenFunction
-        Dim oRetriveVal As New PatientFeedBackBLL
-        Dim objFeedBackFormDetl As New FeedBackFormDto
-        Dim objCriteria As New Criteria
-        Dim ListFeedBackFormDetl As New List(Of FeedBackFormDetlDto)
-        Dim oFeedBackFormDetlBLL As New DialysisBLL
 
         Try
 
@@ -236,7 +227,6 @@ dtPat.Rows(0).Item("PTC_LOADD2").ToString))
                 Response.ContentType = "application/pdf"
                 Response.AddHeader("content-disposition", "inline;filename=" + filename)
                 Response.Write(pdfGenerator.GeneratePdfDocument(True))
-                Dim uu = pdfGenerator.ErrorString
                 If pdfGenerator.ErrorString <> "" Then
                     objGenn.AddToLogFile("LoadDialysisSummary ; Method Name : " & System.Reflection.MethodBase.GetCurrentMethod().Name & ", Exception Name: " & pdfGenerator.ErrorString, Nothing, "", "")
                     objGenn.AddToLogFile("LoadDialysisSummary ; Method Name : " & System.Reflection.MethodBase.GetCurrentMethod().Name & ", Html Content: " & FileData, Nothing, "", "")

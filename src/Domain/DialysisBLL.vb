@@ -46,12 +46,6 @@ Namespace Cylaza.Sysatro.CAS.Domain
                         "WHERE q.hq_group = @p1 ORDER BY q.hq_code", visitNo, group)
         End Function
 
-        ''' <summary>The checked questions of the group's checklist for the session, comma separated.</summary>
-        Public Function checkdialobjstatus(ByVal dvSlno As Integer, ByVal group As String) As String
-            Return Fill("SELECT string_agg(q.hq_question, ', ' ORDER BY q.hq_code) FROM hd_checklist c JOIN hd_question q ON q.hq_code = c.hq_code " &
-                        "WHERE c.dv_slno = @p0 AND q.hq_group = @p1 AND c.statusvalue", dvSlno, group).Rows(0)(0).ToString()
-        End Function
-
         Public Function GetDialysisStaff(ByVal code As String, ByVal condition As String) As DataTable
             Return Fill("SELECT st_code, stc_desc FROM dialysis_staff ORDER BY st_code")
         End Function

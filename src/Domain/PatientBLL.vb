@@ -52,16 +52,4 @@ Namespace Cylaza.Sysatro.CAS.Domain
         End Function
     End Class
 
-    Public Class LabResultBLL
-    End Class
-
-    Public Class PatientFeedBackBLL
-    End Class
-
-    Public Class FeedBackFormDto
-    End Class
-
-    Public Class FeedBackFormDetlDto
-    End Class
-
 End Namespace
